@@ -1,0 +1,627 @@
+Imports System.Windows
+Imports System.Windows.Controls
+Imports System.Windows.Input
+Imports System.Windows.Media
+Imports System.Windows.Shapes
+Imports System.Windows.Threading
+Imports Newtonsoft.Json.Linq
+
+Class MainWindow
+    ''' <summary>
+    ''' Stays False until Window_Loaded has copied the saved settings into the controls, so the
+    ''' checkbox handlers write config only after that.
+    ''' </summary>
+    Dim saveCheck As Boolean = False
+    Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
+        menupanel.Visibility = Visibility.Hidden
+        AppState.Setup()
+        ' The zoom list must load before the task list, because loadtasklist checks each task's
+        ' linked meeting against AppState.zoom_list and clears links it cannot find.
+        loadzoomlist()
+        loadtasklist()
+        startCheckingZoom()
+        useautostart.IsChecked = AppState.autoZoomStart
+        useshadowcheck.IsChecked = AppState.UseShadowsOnTask
+        namebox.Text = AppState.uname
+        saveCheck = True
+    End Sub
+
+
+
+    ''' <summary>
+    ''' The first check runs at once rather than waiting 5 seconds for the first tick.
+    ''' </summary>
+    Sub startCheckingZoom()
+        Dim timer As New DispatcherTimer()
+        With timer
+            .Interval = TimeSpan.FromSeconds(5)
+            AddHandler .Tick, AddressOf checkforZoom
+        End With
+
+        checkforZoom()
+
+        timer.Start()
+    End Sub
+
+    ''' <summary>
+    ''' Rebuilds the time column, the seven day columns and the date header from AppState.
+    ''' </summary>
+    Public Sub loadtasklist()
+
+        Grd.Children.Clear()
+        Topgrd.Children.Clear()
+
+        Dim sv As New ScheduleControl
+
+        '여기 쌓인걸 밑에 gridline추가할때 끌고가자
+        Dim savedLeft As New List(Of Integer)
+
+        For k As Integer = 0 To 23
+            Dim tLab As New Label
+
+
+            ' 24-hour text with a suffix added, for example "13:00 PM".
+            tLab.Content = Convert.ToDateTime(k & ":00").ToString("HH:mm ")
+
+            If (k < 12) Then
+
+                tLab.Content &= "AM"
+
+            Else
+                tLab.Content &= "PM"
+            End If
+
+            tLab.Width = 100
+            tLab.Height = AppState.GetWidth(TimeSpan.FromHours(1))
+
+
+            tLab.FontFamily = New FontFamily("나눔스퀘어_ac")
+
+
+            tLab.FontSize = 16
+            tLab.VerticalAlignment = Windows.VerticalAlignment.Top
+            tLab.HorizontalContentAlignment = Windows.HorizontalAlignment.Center
+            ' The -10 lifts the label so its text sits on the hour gridline.
+            tLab.Margin = New Thickness(0, AppState.getLeft(TimeSpan.FromHours(k)) - 10, 0, 0)
+            ' Keeps one entry per distinct offset, so each hour gridline is drawn once per day
+            ' column.
+            If savedLeft.Contains(AppState.getLeft(TimeSpan.FromHours(k))) = False Then savedLeft.Add(AppState.getLeft(TimeSpan.FromHours(k)))
+            tLab.Padding = New Thickness(0)
+            sv.Add(tLab)
+        Next
+
+
+        Grd.Children.Add(sv)
+
+        ' Scrolls so the current time sits about 90 units below the top.
+        Me.sv.ScrollToVerticalOffset((AppState.getLeft(Now.TimeOfDay) - 90))
+
+        '////////////add task
+        Dim Grddmon As New ScheduleControl
+        Dim Grddtue As New ScheduleControl
+        Dim Grddwed As New ScheduleControl
+        Dim Grddthr As New ScheduleControl
+        Dim Grddfri As New ScheduleControl
+        Dim Grddsat As New ScheduleControl
+        Dim Grddsun As New ScheduleControl
+
+        ' Sunday comes first so the index equals DayOfWeek (Sunday = 0), which is how the current
+        ' day is picked out below.
+        Dim alList() As ScheduleControl = {Grddsun, Grddmon, Grddtue, Grddwed, Grddthr, Grddfri, Grddsat}
+
+
+        For Each ss In savedLeft
+            For Each li As ScheduleControl In alList
+                Dim nLine As New Line
+                nLine.X1 = 0
+                nLine.X2 = 100
+                nLine.Y1 = ss
+                nLine.Y2 = ss
+                nLine.VerticalAlignment = VerticalAlignment.Top
+                nLine.Stroke = New SolidColorBrush(Color.FromRgb(200, 200, 200))
+                li.add(nLine)
+            Next
+        Next
+
+        For Each i As JProperty In AppState.timetableJson.Properties
+            Dim JVal As JToken = i.First
+
+            Dim intime As DateTime = Convert.ToDateTime(JVal("starttime"))
+            Dim outtime As DateTime = Convert.ToDateTime(JVal("endtime"))
+
+            Dim tc As New TaskControl
+
+
+            tc.titlelab.Text = CType(JVal("title"), String)
+            tc.zoomlab.Text = CType(JVal("zoomtitle"), String)
+
+
+            If tc.zoomlab.Text.Trim <> "" Then
+                tc.zoomlab.Text &= vbCrLf & "(이곳을 눌러 줌 실행)"
+
+            End If
+
+            ' A link to a meeting missing from the zoom list is cleared in the in-memory JSON and
+            ' hidden. Nothing is saved here.
+            If JVal("zoomtitle") IsNot Nothing Then
+                If JVal("zoomtitle").ToString <> Nothing Then
+                    If AppState.ZoomContain(JVal("zoomtitle").ToString) = False Then
+                        JVal("zoomtitle") = Nothing
+                        tc.zoomlab.Text = ""
+                    End If
+                End If
+            End If
+
+            If AppState.UseShadowsOnTask = False Then tc.Effect = Nothing
+
+            ' "hh" is 12-hour with no AM/PM, so 13:00 shows as "01:00".
+            tc.TimeLab.Content = intime.ToString("hh:mm") & "~" & outtime.ToString("hh:mm")
+            ' Abs keeps the height positive when endtime is earlier than starttime. The block
+            ' still starts at starttime.
+            tc.Height = Math.Abs(AppState.GetWidth(outtime.Subtract(intime)))
+            tc.Width = 95
+            tc.VerticalAlignment = Windows.VerticalAlignment.Top
+            tc.Padding = New Thickness(0)
+
+            tc.Margin = New Thickness(0, AppState.getLeft(intime.TimeOfDay), 0, 0)
+            tc.jsonProp = JVal
+
+            tc.titlelab.Foreground = New SolidColorBrush(AppState.Theme_ForeColor)
+            tc.zoomlab.Foreground = New SolidColorBrush(Color.FromArgb(200, AppState.Theme_ForeColor.R, AppState.Theme_ForeColor.G, AppState.Theme_ForeColor.B))
+            tc.TimeLab.Foreground = New SolidColorBrush(Color.FromArgb(130, AppState.Theme_ForeColor.R, AppState.Theme_ForeColor.G, AppState.Theme_ForeColor.B))
+
+            tc.ParentWindow = Me
+            tc.jProp = i
+
+            Dim daywk As String = CType(JVal("dayofweek"), String)
+            ' If dayofweek matches none of these codes, the task goes into a fresh control that is
+            ' never added, so it is not shown.
+            Dim gg As New ScheduleControl
+            If daywk = "mon" Then
+                gg = Grddmon
+            ElseIf daywk = "tue" Then
+                gg = Grddtue
+            ElseIf daywk = "wed" Then
+                gg = Grddwed
+            ElseIf daywk = "thr" Then
+                gg = Grddthr
+            ElseIf daywk = "fri" Then
+                gg = Grddfri
+            ElseIf daywk = "sat" Then
+                gg = Grddsat
+            ElseIf daywk = "sun" Then
+                gg = Grddsun
+            End If
+
+            gg.add(tc)
+        Next
+
+        alList(Now.DayOfWeek).Background = New SolidColorBrush(AppState.Now_Date_Color)
+
+        ' Columns are added Sunday to Saturday, matching the header order built below.
+        Grd.Children.Add(Grddsun)
+        Grd.Children.Add(Grddmon)
+        Grd.Children.Add(Grddtue)
+        Grd.Children.Add(Grddwed)
+        Grd.Children.Add(Grddthr)
+        Grd.Children.Add(Grddfri)
+        Grd.Children.Add(Grddsat)
+
+
+        ' On a Wednesday the 10th, DayOfWeek is 3, giving Sunday the 7th.
+        Dim sundayDate As DateTime = Now.Date.AddDays(-Now.DayOfWeek)
+
+
+        ' qp = -1 adds an empty header above the time-label column so the day headers line up with
+        ' the day columns.
+        For qp As Integer = -1 To 6
+            If qp <> -1 Then
+                Dim nodeworkCal As New TopCal
+
+
+                nodeworkCal.DATELAB.Content = sundayDate.AddDays(qp).Day
+                ' dow(0) is Sunday. checkforZoom compares dow(Now.DayOfWeek) with the stored
+                ' dayofweek, so dow must hold the same codes as the branches above ("thr" for
+                ' Thursday).
+                nodeworkCal.DOW.Content = AppState.dow(qp).ToUpper
+
+                ' Sunday and Saturday dates are dimmed.
+                If qp = 0 Or qp = 6 Then
+                    nodeworkCal.DATELAB.Foreground = New SolidColorBrush(Color.FromArgb(180, 0, 0, 0))
+                End If
+
+
+                If sundayDate.AddDays(qp) = Now.Date Then
+                    nodeworkCal.Background = New SolidColorBrush(AppState.Now_Date_Color)
+
+                End If
+
+                Topgrd.Children.Add(nodeworkCal)
+            Else
+                Dim sysTopcal As New TopCal
+                Topgrd.Children.Add(sysTopcal)
+            End If
+
+        Next
+
+        ' Live marker for the current time in the label column. A matching line is drawn in every
+        ' day column.
+        Dim TimeLabel As New BorderedLabel
+
+        With TimeLabel
+            .Margin = New Thickness(0, AppState.getLeft(Now.TimeOfDay) - 10, 0, 0)
+
+            .Text.Content = Now.ToString("HH:mm ")
+            If Now.Hour >= 12 Then
+
+                .Text.Content &= "PM"
+
+            Else
+                .Text.Content &= "AM"
+
+            End If
+
+            .Width = 80
+            .Height = Double.NaN
+            .Text.FontFamily = New FontFamily("나눔스퀘어_ac")
+
+            .Text.FontSize = 16
+            .VerticalAlignment = Windows.VerticalAlignment.Top
+            .Text.HorizontalContentAlignment = HorizontalAlignment.Center
+            .Text.Padding = New Thickness(0)
+        End With
+
+        sv.add(TimeLabel)
+
+        Dim GridLines As New List(Of Line)
+
+        For Each agg As ScheduleControl In alList
+            Dim nLine As New Line
+            nLine.X1 = 0
+            nLine.X2 = 100
+            nLine.Y1 = AppState.getLeft(Now.TimeOfDay)
+            nLine.Y2 = AppState.getLeft(Now.TimeOfDay)
+            nLine.VerticalAlignment = VerticalAlignment.Top
+            nLine.Stroke = New SolidColorBrush(Color.FromArgb(255, 44, 44, 128))
+            agg.add(nLine)
+
+
+            GridLines.Add(nLine)
+        Next
+
+        ' Moves the marker and the lines every 10 seconds.
+        Dim tTimer As New DispatcherTimer
+
+        With tTimer
+            .Interval = TimeSpan.FromSeconds(10)
+            AddHandler .Tick, Sub()
+                                  TimeLabel.Margin = New Thickness(0, AppState.getLeft(Now.TimeOfDay) - 10, 0, 0)
+
+                                  TimeLabel.Text.Content = Now.ToString("HH:mm ")
+                                  If Now.Hour >= 12 Then
+
+                                      TimeLabel.Text.Content &= "PM"
+
+                                  Else
+                                      TimeLabel.Text.Content &= "AM"
+
+                                  End If
+
+                                  For Each ll As Line In GridLines
+                                      ll.Y1 = AppState.getLeft(Now.TimeOfDay)
+                                      ll.Y2 = AppState.getLeft(Now.TimeOfDay)
+                                  Next
+
+                              End Sub
+            .Start()
+        End With
+
+    End Sub
+
+
+    ''' <summary>
+    ''' code, pwd and title must be present in every entry, since ToString is called on them. link
+    ''' is optional.
+    ''' </summary>
+    Public Sub loadzoomlist()
+        zoompanel.Children.Clear()
+        AppState.zoom_list.Clear()
+
+        For Each i As JProperty In AppState.zoomlistJson.Properties
+            Dim JVal As JToken = i.First
+            Dim zc As New zoomlist
+            Dim zp As New ZoomProp
+            With zc
+                .title.Content = JVal("title")
+                .zoomcode.Content = JVal("code").ToString & "   " & JVal("pwd").ToString
+                If JVal("link") IsNot Nothing Then .link = JVal("link").ToString
+                .pwd = JVal("pwd").ToString.Trim
+                .code = JVal("code").ToString.Trim
+                .jProp = i
+                .par = Me
+                .jsonProp = JVal
+
+
+                zp.code = JVal("code").ToString.Trim
+                zp.pass = JVal("pwd").ToString.Trim
+                zp.title = JVal("title").ToString.Trim
+
+
+                If JVal("link") IsNot Nothing Then zp.link = JVal("link").ToString.Trim
+            End With
+            zoompanel.Children.Add(zc)
+
+            AppState.zoom_list.Add(zp)
+
+        Next
+    End Sub
+
+
+    ''' <summary>
+    ''' Opens a task's meeting when Now is strictly between one minute before starttime and
+    ''' starttime. For a 09:00 start that is 08:59:00 to 09:00:00. The comparison relies on
+    ''' starttime parsing to today's date, as a time-only string does.
+    ''' </summary>
+    Public Sub checkforZoom()
+        If AppState.autoZoomStart = False Then
+            Return
+        End If
+
+        For Each i As JProperty In AppState.timetableJson.Properties
+            Dim JVal As JToken = i.First
+
+            If CType(JVal("dayofweek"), String) = AppState.dow(Now.DayOfWeek) Then
+
+
+                Dim intime As DateTime = Convert.ToDateTime(JVal("starttime"))
+                Dim outtime As DateTime = Convert.ToDateTime(JVal("endtime"))
+
+
+                '현재 시간이 설정된 시간보다 크면
+
+                If intime.AddMinutes(-1) < Now And intime > Now AndAlso JVal("zoomtitle") IsNot Nothing Then
+                    If JVal("zoomtitle").ToString <> "" Then
+                        Dim zo As ZoomProp = AppState.ZoomReturn(JVal("zoomtitle").ToString)
+
+
+                        ' The 5-second timer ticks several times inside that minute, so a meeting
+                        ' already in startedzoomList_onTime is skipped. Nothing in this class
+                        ' removes entries.
+                        If AppState.startedzoomList_onTime.Contains(zo) = False Then
+
+                            ' Each value is URI-escaped so spaces or "&" in the code, password or
+                            ' name cannot break the query string.
+                            Process.Start("zoommtg://zoom.us/join?confno=" & System.Uri.EscapeDataString(zo.code) & "&pwd=" & System.Uri.EscapeDataString(zo.pass) & "&uname=" & System.Uri.EscapeDataString(AppState.uname))
+
+                            AppState.startedzoomList_onTime.Add(zo)
+                        End If
+
+                    End If
+                End If
+
+            End If
+
+        Next
+
+    End Sub
+
+    Private Sub Window_MouseDown(sender As Object, e As MouseButtonEventArgs)
+        ' LeftButton is a MouseButtonState. Pressed converts to True, and DragMove needs the
+        ' button held.
+        If e.LeftButton Then Me.DragMove()
+
+    End Sub
+
+    Private Sub Border_MouseDown(sender As Object, e As MouseButtonEventArgs)
+        Me.Close()
+
+    End Sub
+
+    Private Sub Border_MouseDown_1(sender As Object, e As MouseButtonEventArgs)
+        Me.WindowState = WindowState.Minimized
+    End Sub
+
+    ''' <summary>
+    ''' For tasks with no or empty zoomtitle, links first a meeting titled like the task, then
+    ''' GetZoombyTask. Existing links are left alone.
+    ''' </summary>
+    Private Sub Border_MouseDown_2(sender As Object, e As MouseButtonEventArgs)
+        AppState.Msgbox("시간표와 같은 이름을 가진 줌을 연결하거나, 같은 이름의 시간표와 연결된 줌과 연결하는 기능입니다. 같은 이름의 줌이 없거나 줌과 연결된 적이 없는 이름의 시간표는 연결할 수 없습니다.")
+
+
+        For Each i As JProperty In AppState.timetableJson.Properties
+            Dim JVal As JToken = i.First
+            If JVal("zoomtitle") Is Nothing Then
+
+                Dim zp As ZoomProp = AppState.ZoomReturn(JVal("title"))
+                If zp IsNot Nothing Then
+                    JVal("zoomtitle") = zp.title
+                Else
+                    zp = AppState.GetZoombyTask(JVal("title").ToString)
+                    If zp IsNot Nothing Then
+                        JVal("zoomtitle") = zp.title
+                    End If
+                End If
+            Else
+
+                If JVal("zoomtitle").ToString = "" Then
+                    Dim zp As ZoomProp = AppState.ZoomReturn(JVal("title"))
+                    If zp IsNot Nothing Then
+                        JVal("zoomtitle") = zp.title
+                    Else
+                        zp = AppState.GetZoombyTask(JVal("title").ToString)
+                        If zp IsNot Nothing Then
+                            JVal("zoomtitle") = zp.title
+                        End If
+                    End If
+                End If
+            End If
+        Next
+
+        AppState.saveTaskJson()
+        ' loadtasklist scrolls to the current time, so the user's offset is kept and restored.
+        Dim cDouble As Double = sv.VerticalOffset
+        loadtasklist()
+        sv.ScrollToVerticalOffset(cDouble)
+    End Sub
+
+    Private Sub Border_MouseDown_3(sender As Object, e As MouseButtonEventArgs)
+        '작업 추가
+        Dim et As New editTask
+        et.titlelab.Content = "추가"
+        et.editMode = False
+        et.ParentWindow = Me
+        et.ShowDialog()
+    End Sub
+
+    Private Sub Border_MouseEnter(sender As Object, e As MouseEventArgs)
+        CType(sender, Border).Background = New SolidColorBrush(Color.FromRgb(200, 200, 200))
+
+    End Sub
+
+    Private Sub Border_MouseLeave(sender As Object, e As MouseEventArgs)
+        CType(sender, Border).Background = New SolidColorBrush(Color.FromRgb(238, 238, 238))
+
+    End Sub
+
+
+    Private Sub Border_MouseDown_4(sender As Object, e As MouseButtonEventArgs)
+
+        Dim ee As New editZoom
+        ee.titlelab.Content = "추가"
+        ee.editMode = False
+        ee.ParentWindow = Me
+        ee.ShowDialog()
+
+    End Sub
+
+    Private Sub Label_MouseDown(sender As Object, e As MouseButtonEventArgs)
+        Dim inputname As String = AppState.InputBox("새로운 이름을 입력하세요.", AppState.uname)
+
+        ' An empty answer leaves the name unchanged.
+        If inputname <> "" Then
+            AppState.uname = inputname
+            namebox.Text = AppState.uname
+            AppState.configureJson("uname") = AppState.uname
+            AppState.saveConfigJson()
+        End If
+
+    End Sub
+
+    Private Sub useautostart_Click(sender As Object, e As RoutedEventArgs) Handles useautostart.Click
+        If saveCheck Then
+            AppState.configureJson("useZoom") = useautostart.IsChecked.ToString
+            AppState.autoZoomStart = useautostart.IsChecked.Value
+            AppState.saveConfigJson()
+        End If
+
+    End Sub
+
+    Private Sub Border_MouseDown_5(sender As Object, e As MouseButtonEventArgs)
+        If menupanel.Visibility = Visibility.Hidden Then
+            menupanel.Visibility = Visibility.Visible
+        Else
+            menupanel.Visibility = Visibility.Hidden
+        End If
+    End Sub
+
+    Private Sub Border_MouseDown_6(sender As Object, e As MouseButtonEventArgs)
+        If Me.WindowState = WindowState.Maximized Then Me.WindowState = WindowState.Normal Else Me.WindowState = WindowState.Maximized
+    End Sub
+
+    Private Sub Window_SizeChanged(sender As Object, e As SizeChangedEventArgs)
+
+    End Sub
+
+    Private Sub Border_MouseDown_7(sender As Object, e As MouseButtonEventArgs)
+        '시간길이 조절
+        Dim tempName As String = AppState.InputBox("시간표 길이 조정 (기본값 : 5, 최솟값 : 0.3)", AppState.Viewscale)
+
+        If tempName <> "" Then
+
+            If IsNumeric(tempName) Then
+                ' IsNumeric passed, so the string converts to a number for this comparison. The
+                ' minimum scale is 0.3.
+                If tempName >= 0.3 Then
+                    AppState.Viewscale = tempName
+                    AppState.configureJson("viewscale") = tempName
+                    AppState.saveConfigJson()
+                    loadtasklist()
+                Else
+                    AppState.Msgbox(tempName & "은 최솟값 아랫값입니다.")
+                End If
+            Else
+                AppState.Msgbox("숫자 값이 아닙니다.")
+            End If
+
+        End If
+
+    End Sub
+
+    Private Sub Border_MouseDown_8(sender As Object, e As MouseButtonEventArgs)
+
+        Try
+            ' The current colour is offered as #AARRGGBB.
+            Dim tempName As String = AppState.InputBox("시간표 색상(hex)(# 포함해서 써주세요)", String.Format("#{0:X2}{1:X2}{2:X2}{3:X2}", AppState.Theme_Color.A, AppState.Theme_Color.R, AppState.Theme_Color.G, AppState.Theme_Color.B))
+
+            Dim ff As String = tempName
+            If tempName <> "" Then
+                ' Invalid text throws here. The catch shows the message, and nothing is saved.
+                AppState.Theme_Color = CType(System.Windows.Media.ColorConverter.ConvertFromString(ff), Color)
+                AppState.configureJson("taskcolor") = tempName
+
+                AppState.saveConfigJson()
+                loadtasklist()
+
+
+
+            End If
+        Catch ex As Exception
+            AppState.Msgbox(ex.Message)
+        End Try
+
+    End Sub
+
+    Private Sub Border_MouseDown_9(sender As Object, e As MouseButtonEventArgs)
+
+        Try
+            Dim tempName As String = AppState.InputBox("시간표 글자 색상(hex)(# 포함해서 써주세요)", String.Format("#{0:X2}{1:X2}{2:X2}{3:X2}", AppState.Theme_ForeColor.A, AppState.Theme_ForeColor.R, AppState.Theme_ForeColor.G, AppState.Theme_ForeColor.B))
+
+            Dim ff As String = tempName
+            If tempName <> "" Then
+                AppState.Theme_ForeColor = CType(System.Windows.Media.ColorConverter.ConvertFromString(ff), Color)
+                ' The text colour is always opaque in this session. The config keeps the string as
+                ' typed.
+                AppState.Theme_ForeColor.A = 255
+                AppState.configureJson("taskforecolor") = tempName
+
+                AppState.saveConfigJson()
+                loadtasklist()
+
+
+
+            End If
+        Catch ex As Exception
+            AppState.Msgbox(ex.Message)
+        End Try
+    End Sub
+
+    Private Sub useshadowcheck_Click(sender As Object, e As RoutedEventArgs) Handles useshadowcheck.Click
+        If saveCheck Then
+            AppState.configureJson("useshadow") = useshadowcheck.IsChecked.ToString
+            AppState.UseShadowsOnTask = useshadowcheck.IsChecked.Value
+            AppState.saveConfigJson()
+            ' Keeps the scroll position across the rebuild.
+            Dim f As Double = sv.VerticalOffset
+            loadtasklist()
+            sv.ScrollToVerticalOffset(f)
+        End If
+
+
+    End Sub
+
+    Private Sub Border_MouseDown_10(sender As Object, e As MouseButtonEventArgs)
+        Dim cu As New CheckUpdate
+        cu.ShowDialog()
+    End Sub
+End Class
