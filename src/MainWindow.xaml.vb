@@ -44,6 +44,12 @@ Class MainWindow
     End Sub
 
     ''' <summary>
+    ''' The timer that moves the current-time marker of the latest build; loadtasklist stops the
+    ''' previous one before it starts a new one.
+    ''' </summary>
+    Dim tTimer As DispatcherTimer
+
+    ''' <summary>
     ''' Rebuilds the time column, the seven day columns and the date header from AppState.
     ''' </summary>
     Public Sub loadtasklist()
@@ -290,7 +296,8 @@ Class MainWindow
         Next
 
         ' Moves the marker and the lines every 10 seconds.
-        Dim tTimer As New DispatcherTimer
+        If tTimer IsNot Nothing Then tTimer.Stop()
+        tTimer = New DispatcherTimer
 
         With tTimer
             .Interval = TimeSpan.FromSeconds(10)
