@@ -31,7 +31,6 @@ Module AppState
     Sub Setup()
         If My.Computer.FileSystem.DirectoryExists(root) = False Then
             configureJson = New JObject
-            Dim conf = configureJson
             Dim text As String
             Do
                 ' Keeps asking until a non-empty name is given, because the name is later sent as
@@ -40,18 +39,17 @@ Module AppState
                 If text = "" Then
                     Msgbox("사용할 이름을 입력해 주세요.")
                 Else
-                    conf.Add("uname", text)
+                    configureJson.Add("uname", text)
                     Exit Do
                 End If
             Loop
             ' Settings are stored as strings and read back through GetJsonValue, so both branches
             ' load from the file the same way.
-            conf.Add("useZoom", "True")
-            conf.Add("viewscale", "5")
-            conf.Add("taskcolor", "#B5B8B5FF")
-            conf.Add("taskforecolor", "#FFFFFFFF")
-            conf.Add("useshadow", "True")
-            conf = Nothing
+            configureJson.Add("useZoom", "True")
+            configureJson.Add("viewscale", "5")
+            configureJson.Add("taskcolor", "#B5B8B5FF")
+            configureJson.Add("taskforecolor", "#FFFFFFFF")
+            configureJson.Add("useshadow", "True")
             'first processing.
             My.Computer.FileSystem.CreateDirectory(root)
             My.Computer.FileSystem.WriteAllText(timetablejsonPath, "{" + vbCrLf + "}", False)
@@ -90,14 +88,14 @@ Module AppState
     ''' being created. Returns False if any file had to be created.
     ''' </summary>
     Function checkJson()
-        Dim ebool As Integer = 0
+        Dim missingCount As Integer = 0
         For Each js As String In jsonlist
             If My.Computer.FileSystem.FileExists(js) = False Then
                 My.Computer.FileSystem.WriteAllText(js, "{" + vbCrLf + "}", False)
-                ebool += 1
+                missingCount += 1
             End If
         Next
-        If ebool > 0 Then Return False
+        If missingCount > 0 Then Return False
         Return True
     End Function
     ''' <summary>
