@@ -186,14 +186,14 @@ Module AppState
             Return Nothing
         End Try
     End Function
-    Function getLeft(t As TimeSpan) As Integer
+    Function GetTop(t As TimeSpan) As Integer
         Dim ts As Integer
         ' Minutes are rounded to a whole number before scaling. For example, 1h30m at Viewscale 5
         ' gives 450.
         ts = t.TotalMinutes
         Return Math.Round(ts * Viewscale)
     End Function
-    Function GetWidth(t As TimeSpan) As Integer
+    Function GetHeight(t As TimeSpan) As Integer
         Dim ts As Integer
         ts = t.TotalMinutes
         Return Math.Round(ts * Viewscale)

@@ -60,7 +60,7 @@ Class MainWindow
         Dim sv As New ScheduleControl
 
         '여기 쌓인걸 밑에 gridline추가할때 끌고가자
-        Dim savedLeft As New List(Of Integer)
+        Dim hourOffsets As New List(Of Integer)
 
         For k As Integer = 0 To 23
             Dim tLab As New Label
@@ -78,7 +78,7 @@ Class MainWindow
             End If
 
             tLab.Width = 100
-            tLab.Height = AppState.GetWidth(TimeSpan.FromHours(1))
+            tLab.Height = AppState.GetHeight(TimeSpan.FromHours(1))
 
 
             tLab.FontFamily = New FontFamily("나눔스퀘어_ac")
@@ -88,10 +88,10 @@ Class MainWindow
             tLab.VerticalAlignment = Windows.VerticalAlignment.Top
             tLab.HorizontalContentAlignment = Windows.HorizontalAlignment.Center
             ' The -10 lifts the label so its text sits on the hour gridline.
-            tLab.Margin = New Thickness(0, AppState.getLeft(TimeSpan.FromHours(k)) - 10, 0, 0)
+            tLab.Margin = New Thickness(0, AppState.GetTop(TimeSpan.FromHours(k)) - 10, 0, 0)
             ' Keeps one entry per distinct offset, so each hour gridline is drawn once per day
             ' column.
-            If savedLeft.Contains(AppState.getLeft(TimeSpan.FromHours(k))) = False Then savedLeft.Add(AppState.getLeft(TimeSpan.FromHours(k)))
+            If hourOffsets.Contains(AppState.GetTop(TimeSpan.FromHours(k))) = False Then hourOffsets.Add(AppState.GetTop(TimeSpan.FromHours(k)))
             tLab.Padding = New Thickness(0)
             sv.Add(tLab)
         Next
@@ -100,7 +100,7 @@ Class MainWindow
         Grd.Children.Add(sv)
 
         ' Scrolls so the current time sits about 90 units below the top.
-        Me.sv.ScrollToVerticalOffset((AppState.getLeft(Now.TimeOfDay) - 90))
+        Me.sv.ScrollToVerticalOffset((AppState.GetTop(Now.TimeOfDay) - 90))
 
         '////////////add task
         Dim Grddmon As New ScheduleControl
@@ -116,13 +116,13 @@ Class MainWindow
         Dim alList() As ScheduleControl = {Grddsun, Grddmon, Grddtue, Grddwed, Grddthr, Grddfri, Grddsat}
 
 
-        For Each ss In savedLeft
+        For Each hourOffset In hourOffsets
             For Each li As ScheduleControl In alList
                 Dim nLine As New Line
                 nLine.X1 = 0
                 nLine.X2 = 100
-                nLine.Y1 = ss
-                nLine.Y2 = ss
+                nLine.Y1 = hourOffset
+                nLine.Y2 = hourOffset
                 nLine.VerticalAlignment = VerticalAlignment.Top
                 nLine.Stroke = New SolidColorBrush(Color.FromRgb(200, 200, 200))
                 li.add(nLine)
@@ -164,12 +164,12 @@ Class MainWindow
             tc.TimeLab.Content = intime.ToString("hh:mm") & "~" & outtime.ToString("hh:mm")
             ' Abs keeps the height positive when endtime is earlier than starttime. The block
             ' still starts at starttime.
-            tc.Height = Math.Abs(AppState.GetWidth(outtime.Subtract(intime)))
+            tc.Height = Math.Abs(AppState.GetHeight(outtime.Subtract(intime)))
             tc.Width = 95
             tc.VerticalAlignment = Windows.VerticalAlignment.Top
             tc.Padding = New Thickness(0)
 
-            tc.Margin = New Thickness(0, AppState.getLeft(intime.TimeOfDay), 0, 0)
+            tc.Margin = New Thickness(0, AppState.GetTop(intime.TimeOfDay), 0, 0)
             tc.jsonProp = JVal
 
             tc.titlelab.Foreground = New SolidColorBrush(AppState.Theme_ForeColor)
@@ -255,7 +255,7 @@ Class MainWindow
         Dim TimeLabel As New BorderedLabel
 
         With TimeLabel
-            .Margin = New Thickness(0, AppState.getLeft(Now.TimeOfDay) - 10, 0, 0)
+            .Margin = New Thickness(0, AppState.GetTop(Now.TimeOfDay) - 10, 0, 0)
 
             .Text.Content = Now.ToString("HH:mm ")
             If Now.Hour >= 12 Then
@@ -285,8 +285,8 @@ Class MainWindow
             Dim nLine As New Line
             nLine.X1 = 0
             nLine.X2 = 100
-            nLine.Y1 = AppState.getLeft(Now.TimeOfDay)
-            nLine.Y2 = AppState.getLeft(Now.TimeOfDay)
+            nLine.Y1 = AppState.GetTop(Now.TimeOfDay)
+            nLine.Y2 = AppState.GetTop(Now.TimeOfDay)
             nLine.VerticalAlignment = VerticalAlignment.Top
             nLine.Stroke = New SolidColorBrush(Color.FromArgb(255, 44, 44, 128))
             agg.add(nLine)
@@ -302,7 +302,7 @@ Class MainWindow
         With tTimer
             .Interval = TimeSpan.FromSeconds(10)
             AddHandler .Tick, Sub()
-                                  TimeLabel.Margin = New Thickness(0, AppState.getLeft(Now.TimeOfDay) - 10, 0, 0)
+                                  TimeLabel.Margin = New Thickness(0, AppState.GetTop(Now.TimeOfDay) - 10, 0, 0)
 
                                   TimeLabel.Text.Content = Now.ToString("HH:mm ")
                                   If Now.Hour >= 12 Then
@@ -315,8 +315,8 @@ Class MainWindow
                                   End If
 
                                   For Each ll As Line In GridLines
-                                      ll.Y1 = AppState.getLeft(Now.TimeOfDay)
-                                      ll.Y2 = AppState.getLeft(Now.TimeOfDay)
+                                      ll.Y1 = AppState.GetTop(Now.TimeOfDay)
+                                      ll.Y2 = AppState.GetTop(Now.TimeOfDay)
                                   Next
 
                               End Sub
