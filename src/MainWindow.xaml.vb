@@ -47,7 +47,7 @@ Class MainWindow
     ''' The timer that moves the current-time marker of the latest build; loadtasklist stops the
     ''' previous one before it starts a new one.
     ''' </summary>
-    Dim tTimer As DispatcherTimer
+    Dim markerTimer As DispatcherTimer
 
     ''' <summary>
     ''' Rebuilds the time column, the seven day columns and the date header from AppState.
@@ -57,7 +57,7 @@ Class MainWindow
         Grd.Children.Clear()
         Topgrd.Children.Clear()
 
-        Dim sv As New ScheduleControl
+        Dim timeColumn As New ScheduleControl
 
         '여기 쌓인걸 밑에 gridline추가할때 끌고가자
         Dim hourOffsets As New List(Of Integer)
@@ -93,14 +93,14 @@ Class MainWindow
             ' column.
             If hourOffsets.Contains(AppState.GetTop(TimeSpan.FromHours(k))) = False Then hourOffsets.Add(AppState.GetTop(TimeSpan.FromHours(k)))
             tLab.Padding = New Thickness(0)
-            sv.Add(tLab)
+            timeColumn.Add(tLab)
         Next
 
 
-        Grd.Children.Add(sv)
+        Grd.Children.Add(timeColumn)
 
         ' Scrolls so the current time sits about 90 units below the top.
-        Me.sv.ScrollToVerticalOffset((AppState.GetTop(Now.TimeOfDay) - 90))
+        sv.ScrollToVerticalOffset((AppState.GetTop(Now.TimeOfDay) - 90))
 
         '////////////add task
         Dim Grddmon As New ScheduleControl
@@ -222,30 +222,30 @@ Class MainWindow
         ' the day columns.
         For qp As Integer = -1 To 6
             If qp <> -1 Then
-                Dim nodeworkCal As New TopCal
+                Dim dayHeader As New TopCal
 
 
-                nodeworkCal.DATELAB.Content = sundayDate.AddDays(qp).Day
+                dayHeader.DATELAB.Content = sundayDate.AddDays(qp).Day
                 ' dow(0) is Sunday. checkforZoom compares dow(Now.DayOfWeek) with the stored
                 ' dayofweek, so dow must hold the same codes as the branches above ("thr" for
                 ' Thursday).
-                nodeworkCal.DOW.Content = AppState.dow(qp).ToUpper
+                dayHeader.DOW.Content = AppState.dow(qp).ToUpper
 
                 ' Sunday and Saturday dates are dimmed.
                 If qp = 0 Or qp = 6 Then
-                    nodeworkCal.DATELAB.Foreground = New SolidColorBrush(Color.FromArgb(180, 0, 0, 0))
+                    dayHeader.DATELAB.Foreground = New SolidColorBrush(Color.FromArgb(180, 0, 0, 0))
                 End If
 
 
                 If sundayDate.AddDays(qp) = Now.Date Then
-                    nodeworkCal.Background = New SolidColorBrush(AppState.Now_Date_Color)
+                    dayHeader.Background = New SolidColorBrush(AppState.Now_Date_Color)
 
                 End If
 
-                Topgrd.Children.Add(nodeworkCal)
+                Topgrd.Children.Add(dayHeader)
             Else
-                Dim sysTopcal As New TopCal
-                Topgrd.Children.Add(sysTopcal)
+                Dim cornerHeader As New TopCal
+                Topgrd.Children.Add(cornerHeader)
             End If
 
         Next
@@ -277,9 +277,9 @@ Class MainWindow
             .Text.Padding = New Thickness(0)
         End With
 
-        sv.add(TimeLabel)
+        timeColumn.add(TimeLabel)
 
-        Dim GridLines As New List(Of Line)
+        Dim markerLines As New List(Of Line)
 
         For Each agg As ScheduleControl In alList
             Dim nLine As New Line
@@ -292,14 +292,14 @@ Class MainWindow
             agg.add(nLine)
 
 
-            GridLines.Add(nLine)
+            markerLines.Add(nLine)
         Next
 
         ' Moves the marker and the lines every 10 seconds.
-        If tTimer IsNot Nothing Then tTimer.Stop()
-        tTimer = New DispatcherTimer
+        If markerTimer IsNot Nothing Then markerTimer.Stop()
+        markerTimer = New DispatcherTimer
 
-        With tTimer
+        With markerTimer
             .Interval = TimeSpan.FromSeconds(10)
             AddHandler .Tick, Sub()
                                   TimeLabel.Margin = New Thickness(0, AppState.GetTop(Now.TimeOfDay) - 10, 0, 0)
@@ -314,7 +314,7 @@ Class MainWindow
 
                                   End If
 
-                                  For Each ll As Line In GridLines
+                                  For Each ll As Line In markerLines
                                       ll.Y1 = AppState.GetTop(Now.TimeOfDay)
                                       ll.Y2 = AppState.GetTop(Now.TimeOfDay)
                                   Next
@@ -467,9 +467,9 @@ Class MainWindow
 
         AppState.saveTaskJson()
         ' loadtasklist scrolls to the current time, so the user's offset is kept and restored.
-        Dim cDouble As Double = sv.VerticalOffset
+        Dim offset As Double = sv.VerticalOffset
         loadtasklist()
-        sv.ScrollToVerticalOffset(cDouble)
+        sv.ScrollToVerticalOffset(offset)
     End Sub
 
     Private Sub Border_MouseDown_3(sender As Object, e As MouseButtonEventArgs)
@@ -619,9 +619,9 @@ Class MainWindow
             AppState.UseShadowsOnTask = useshadowcheck.IsChecked.Value
             AppState.saveConfigJson()
             ' Keeps the scroll position across the rebuild.
-            Dim f As Double = sv.VerticalOffset
+            Dim offset As Double = sv.VerticalOffset
             loadtasklist()
-            sv.ScrollToVerticalOffset(f)
+            sv.ScrollToVerticalOffset(offset)
         End If
 
 
