@@ -542,20 +542,20 @@ Class MainWindow
 
     Private Sub Border_MouseDown_7(sender As Object, e As MouseButtonEventArgs)
         '시간길이 조절
-        Dim tempName As String = AppState.InputBox("시간표 길이 조정 (기본값 : 5, 최솟값 : 0.3)", AppState.Viewscale)
+        Dim scaleText As String = AppState.InputBox("시간표 길이 조정 (기본값 : 5, 최솟값 : 0.3)", AppState.Viewscale)
 
-        If tempName <> "" Then
+        If scaleText <> "" Then
 
-            If IsNumeric(tempName) Then
+            If IsNumeric(scaleText) Then
                 ' IsNumeric passed, so the string converts to a number for this comparison. The
                 ' minimum scale is 0.3.
-                If tempName >= 0.3 Then
-                    AppState.Viewscale = tempName
-                    AppState.configureJson("viewscale") = tempName
+                If scaleText >= 0.3 Then
+                    AppState.Viewscale = scaleText
+                    AppState.configureJson("viewscale") = scaleText
                     AppState.saveConfigJson()
                     loadtasklist()
                 Else
-                    AppState.Msgbox(tempName & "은 최솟값 아랫값입니다.")
+                    AppState.Msgbox(scaleText & "은 최솟값 아랫값입니다.")
                 End If
             Else
                 AppState.Msgbox("숫자 값이 아닙니다.")
@@ -569,13 +569,12 @@ Class MainWindow
 
         Try
             ' The current colour is offered as #AARRGGBB.
-            Dim tempName As String = AppState.InputBox("시간표 색상(hex)(# 포함해서 써주세요)", String.Format("#{0:X2}{1:X2}{2:X2}{3:X2}", AppState.Theme_Color.A, AppState.Theme_Color.R, AppState.Theme_Color.G, AppState.Theme_Color.B))
+            Dim colorText As String = AppState.InputBox("시간표 색상(hex)(# 포함해서 써주세요)", String.Format("#{0:X2}{1:X2}{2:X2}{3:X2}", AppState.Theme_Color.A, AppState.Theme_Color.R, AppState.Theme_Color.G, AppState.Theme_Color.B))
 
-            Dim ff As String = tempName
-            If tempName <> "" Then
+            If colorText <> "" Then
                 ' Invalid text throws here. The catch shows the message, and nothing is saved.
-                AppState.Theme_Color = CType(System.Windows.Media.ColorConverter.ConvertFromString(ff), Color)
-                AppState.configureJson("taskcolor") = tempName
+                AppState.Theme_Color = System.Windows.Media.ColorConverter.ConvertFromString(colorText)
+                AppState.configureJson("taskcolor") = colorText
 
                 AppState.saveConfigJson()
                 loadtasklist()
@@ -592,15 +591,14 @@ Class MainWindow
     Private Sub Border_MouseDown_9(sender As Object, e As MouseButtonEventArgs)
 
         Try
-            Dim tempName As String = AppState.InputBox("시간표 글자 색상(hex)(# 포함해서 써주세요)", String.Format("#{0:X2}{1:X2}{2:X2}{3:X2}", AppState.Theme_ForeColor.A, AppState.Theme_ForeColor.R, AppState.Theme_ForeColor.G, AppState.Theme_ForeColor.B))
+            Dim colorText As String = AppState.InputBox("시간표 글자 색상(hex)(# 포함해서 써주세요)", String.Format("#{0:X2}{1:X2}{2:X2}{3:X2}", AppState.Theme_ForeColor.A, AppState.Theme_ForeColor.R, AppState.Theme_ForeColor.G, AppState.Theme_ForeColor.B))
 
-            Dim ff As String = tempName
-            If tempName <> "" Then
-                AppState.Theme_ForeColor = CType(System.Windows.Media.ColorConverter.ConvertFromString(ff), Color)
+            If colorText <> "" Then
+                AppState.Theme_ForeColor = System.Windows.Media.ColorConverter.ConvertFromString(colorText)
                 ' The text colour is always opaque in this session. The config keeps the string as
                 ' typed.
                 AppState.Theme_ForeColor.A = 255
-                AppState.configureJson("taskforecolor") = tempName
+                AppState.configureJson("taskforecolor") = colorText
 
                 AppState.saveConfigJson()
                 loadtasklist()
