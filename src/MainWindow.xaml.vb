@@ -345,7 +345,7 @@ Class MainWindow
                 .pwd = JVal("pwd").ToString.Trim
                 .code = JVal("code").ToString.Trim
                 .jProp = i
-                .par = Me
+                .ParentWindow = Me
                 .jsonProp = JVal
 
 

@@ -64,9 +64,9 @@ Public Class TaskControl
     Private Sub deletelab_MouseDown(sender As Object, e As Input.MouseButtonEventArgs) Handles deletelab.MouseDown
         jProp.Remove()
         saveTaskJson()
-        Dim m = ParentWindow.sv.VerticalOffset
+        Dim offset = ParentWindow.sv.VerticalOffset
         ParentWindow.loadtasklist()
-        ParentWindow.sv.ScrollToVerticalOffset(m)
+        ParentWindow.sv.ScrollToVerticalOffset(offset)
     End Sub
 
     Private Sub zoomlab_MouseDown(sender As Object, e As Input.MouseButtonEventArgs) Handles zoomlab.MouseDown

@@ -69,9 +69,9 @@ Public Class editTask
             AppState.saveTaskJson()
             ' The scroll offset is saved before loadtasklist and restored afterwards, so the list
             ' keeps its position after it is rebuilt.
-            Dim svt As Double = ParentWindow.sv.VerticalOffset
+            Dim offset As Double = ParentWindow.sv.VerticalOffset
             ParentWindow.loadtasklist()
-            ParentWindow.sv.ScrollToVerticalOffset(svt)
+            ParentWindow.sv.ScrollToVerticalOffset(offset)
             Me.Close()
             Exit Sub
         Else
@@ -198,9 +198,9 @@ Public Class editTask
             End If
 
             AppState.saveTaskJson()
-            Dim svt As Double = ParentWindow.sv.VerticalOffset
+            Dim offset As Double = ParentWindow.sv.VerticalOffset
             ParentWindow.loadtasklist()
-            ParentWindow.sv.ScrollToVerticalOffset(svt)
+            ParentWindow.sv.ScrollToVerticalOffset(offset)
             Me.Close()
         End If
     End Sub
@@ -223,9 +223,9 @@ Public Class editTask
         ' has to be set when editing.
         jProp.Remove()
         AppState.saveTaskJson()
-        Dim svt As Double = ParentWindow.sv.VerticalOffset
+        Dim offset As Double = ParentWindow.sv.VerticalOffset
         ParentWindow.loadtasklist()
-        ParentWindow.sv.ScrollToVerticalOffset(svt)
+        ParentWindow.sv.ScrollToVerticalOffset(offset)
 
         Me.Close()
     End Sub

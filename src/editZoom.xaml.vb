@@ -107,10 +107,10 @@ Public Class editZoom
             saveZoomJson()
 
             ' Offset is read before the reload and restored after it, so the view stays in place.
-            Dim val = ParentWindow.sv.VerticalOffset
+            Dim offset = ParentWindow.sv.VerticalOffset
             ParentWindow.loadzoomlist()
             ParentWindow.loadtasklist()
-            ParentWindow.sv.ScrollToVerticalOffset(val)
+            ParentWindow.sv.ScrollToVerticalOffset(offset)
             Close()
         End If
     End Sub

@@ -5,7 +5,7 @@
 Public Class zoomlist
     Public link, pwd, code As String
     Public jProp As Newtonsoft.Json.Linq.JProperty
-    Public par As MainWindow
+    Public ParentWindow As MainWindow
     Public jsonProp As Newtonsoft.Json.Linq.JToken
 
     Private Sub UserControl_MouseEnter(sender As Object, e As MouseEventArgs)
@@ -28,7 +28,7 @@ Public Class zoomlist
         Dim ez As New editZoom
         ez.titlelab.Content = "'" + jsonProp("title").ToString + "' 수정"
         ez.jsonProp = jsonProp
-        ez.ParentWindow = par
+        ez.ParentWindow = ParentWindow
         ez.ShowDialog()
     End Sub
 
@@ -38,9 +38,9 @@ Public Class zoomlist
     Private Sub deletelab_MouseDown(sender As Object, e As MouseButtonEventArgs) Handles deletelab.MouseDown
         jProp.Remove()
         saveZoomJson()
-        Dim m = par.sv.VerticalOffset
-        par.loadzoomlist()
-        par.loadtasklist()
-        par.sv.ScrollToVerticalOffset(m)
+        Dim offset = ParentWindow.sv.VerticalOffset
+        ParentWindow.loadzoomlist()
+        ParentWindow.loadtasklist()
+        ParentWindow.sv.ScrollToVerticalOffset(offset)
     End Sub
 End Class
