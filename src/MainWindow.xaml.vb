@@ -113,11 +113,11 @@ Class MainWindow
 
         ' Sunday comes first so the index equals DayOfWeek (Sunday = 0), which is how the current
         ' day is picked out below.
-        Dim alList() As ScheduleControl = {Grddsun, Grddmon, Grddtue, Grddwed, Grddthr, Grddfri, Grddsat}
+        Dim dayColumns() As ScheduleControl = {Grddsun, Grddmon, Grddtue, Grddwed, Grddthr, Grddfri, Grddsat}
 
 
         For Each hourOffset In hourOffsets
-            For Each li As ScheduleControl In alList
+            For Each column As ScheduleControl In dayColumns
                 Dim nLine As New Line
                 nLine.X1 = 0
                 nLine.X2 = 100
@@ -125,7 +125,7 @@ Class MainWindow
                 nLine.Y2 = hourOffset
                 nLine.VerticalAlignment = VerticalAlignment.Top
                 nLine.Stroke = New SolidColorBrush(Color.FromRgb(200, 200, 200))
-                li.add(nLine)
+                column.add(nLine)
             Next
         Next
 
@@ -182,27 +182,27 @@ Class MainWindow
             Dim daywk As String = CType(JVal("dayofweek"), String)
             ' If dayofweek matches none of these codes, the task goes into a fresh control that is
             ' never added, so it is not shown.
-            Dim gg As New ScheduleControl
+            Dim dayColumn As New ScheduleControl
             If daywk = "mon" Then
-                gg = Grddmon
+                dayColumn = Grddmon
             ElseIf daywk = "tue" Then
-                gg = Grddtue
+                dayColumn = Grddtue
             ElseIf daywk = "wed" Then
-                gg = Grddwed
+                dayColumn = Grddwed
             ElseIf daywk = "thr" Then
-                gg = Grddthr
+                dayColumn = Grddthr
             ElseIf daywk = "fri" Then
-                gg = Grddfri
+                dayColumn = Grddfri
             ElseIf daywk = "sat" Then
-                gg = Grddsat
+                dayColumn = Grddsat
             ElseIf daywk = "sun" Then
-                gg = Grddsun
+                dayColumn = Grddsun
             End If
 
-            gg.add(tc)
+            dayColumn.add(tc)
         Next
 
-        alList(Now.DayOfWeek).Background = New SolidColorBrush(AppState.Now_Date_Color)
+        dayColumns(Now.DayOfWeek).Background = New SolidColorBrush(AppState.Now_Date_Color)
 
         ' Columns are added Sunday to Saturday, matching the header order built below.
         Grd.Children.Add(Grddsun)
@@ -218,26 +218,26 @@ Class MainWindow
         Dim sundayDate As DateTime = Now.Date.AddDays(-Now.DayOfWeek)
 
 
-        ' qp = -1 adds an empty header above the time-label column so the day headers line up with
-        ' the day columns.
-        For qp As Integer = -1 To 6
-            If qp <> -1 Then
+        ' dayIndex = -1 adds an empty header above the time-label column so the day headers line up
+        ' with the day columns.
+        For dayIndex As Integer = -1 To 6
+            If dayIndex <> -1 Then
                 Dim dayHeader As New TopCal
 
 
-                dayHeader.DATELAB.Content = sundayDate.AddDays(qp).Day
+                dayHeader.DATELAB.Content = sundayDate.AddDays(dayIndex).Day
                 ' dow(0) is Sunday. checkforZoom compares dow(Now.DayOfWeek) with the stored
                 ' dayofweek, so dow must hold the same codes as the branches above ("thr" for
                 ' Thursday).
-                dayHeader.DOW.Content = AppState.dow(qp).ToUpper
+                dayHeader.DOW.Content = AppState.dow(dayIndex).ToUpper
 
                 ' Sunday and Saturday dates are dimmed.
-                If qp = 0 Or qp = 6 Then
+                If dayIndex = 0 Or dayIndex = 6 Then
                     dayHeader.DATELAB.Foreground = New SolidColorBrush(Color.FromArgb(180, 0, 0, 0))
                 End If
 
 
-                If sundayDate.AddDays(qp) = Now.Date Then
+                If sundayDate.AddDays(dayIndex) = Now.Date Then
                     dayHeader.Background = New SolidColorBrush(AppState.Now_Date_Color)
 
                 End If
@@ -281,7 +281,7 @@ Class MainWindow
 
         Dim markerLines As New List(Of Line)
 
-        For Each agg As ScheduleControl In alList
+        For Each column As ScheduleControl In dayColumns
             Dim nLine As New Line
             nLine.X1 = 0
             nLine.X2 = 100
@@ -289,7 +289,7 @@ Class MainWindow
             nLine.Y2 = AppState.GetTop(Now.TimeOfDay)
             nLine.VerticalAlignment = VerticalAlignment.Top
             nLine.Stroke = New SolidColorBrush(Color.FromArgb(255, 44, 44, 128))
-            agg.add(nLine)
+            column.add(nLine)
 
 
             markerLines.Add(nLine)
